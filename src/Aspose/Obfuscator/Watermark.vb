@@ -1,0 +1,18 @@
+Namespace Aspose.Obfuscator
+Public Class Watermark 
+	Inherits Attribute
+	Private appName As String
+	Public Sub New(ByVal a As String)
+		' appName is assigned only here, so a always returns this value.
+		appName = a
+	End Sub
+	Public Overridable Property a() As String
+		Get
+			Return appName
+		End Get
+		Set(ByVal value As String)
+			value = appName
+		End Set
+	End Property
+End Class
+End Namespace
