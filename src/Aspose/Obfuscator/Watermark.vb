@@ -3,7 +3,6 @@ Public Class Watermark
 	Inherits Attribute
 	Private appName As String
 	Public Sub New(ByVal a As String)
-		' appName is assigned only here, so a always returns this value.
 		appName = a
 	End Sub
 	Public Overridable Property a() As String
@@ -11,7 +10,7 @@ Public Class Watermark
 			Return appName
 		End Get
 		Set(ByVal value As String)
-			value = appName
+			appName = value
 		End Set
 	End Property
 End Class
