@@ -420,7 +420,7 @@ DummyFun1:
                     objRijndaelManaged.CreateDecryptor(arrWork, arrKey), _
                     CryptoStreamMode.Read)
                     objCryptoStream.Read(arrWorkEnc2, 0, arrWorkEnc2.Length)
-                    objCryptoStream.FlushFinalBlock()
+                    If Not objCryptoStream.HasFlushedFinalBlock Then objCryptoStream.FlushFinalBlock()
                     objMemoryStream.Close()
                     objCryptoStream.Close()
                 Catch Exc As Exception
