@@ -762,6 +762,8 @@ DummyFun1:
 
             nKeyBytes = UBound(aBytes) - LBound(aBytes) + 1
             If nKeyBytes < 0 Or nKeyBytes > MAXKEYBYTES Then
+            'The key is cut to MAXKEYBYTES bytes
+            If nKeyBytes > MAXKEYBYTES Then nKeyBytes = MAXKEYBYTES
                 InitializeHashTable = x
                 Exit Function
             End If
