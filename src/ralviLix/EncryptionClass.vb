@@ -580,9 +580,9 @@ DummyFun1:
 
             For L = 1 To lngCount
                 strBuff = Mid$(strData, lngLen + 1, 8)
-                bytData = System.Text.Encoding.Default.GetBytes(strBuff)
+                bytData = System.Text.Encoding.GetEncoding(1252).GetBytes(strBuff)
                 Call BFEncrypt(bytData)
-                strBuff = System.Text.Encoding.Default.GetString(bytData)
+                strBuff = System.Text.Encoding.GetEncoding(1252).GetString(bytData)
                 Mid$(BFEncryptString, lngLen + 1, 8) = strBuff
                 lngLen = lngLen + 8
             Next
@@ -606,9 +606,9 @@ DummyFun1:
             lngPos = 0
             For L = 1 To lngCount
                 strBuff = Mid$(strData, lngPos + 1, 8)
-                bytData = System.Text.Encoding.Default.GetBytes(strBuff)
+                bytData = System.Text.Encoding.GetEncoding(1252).GetBytes(strBuff)
                 Call BFDecrypt(bytData)
-                strBuff = System.Text.Encoding.Default.GetString(bytData)
+                strBuff = System.Text.Encoding.GetEncoding(1252).GetString(bytData)
                 Mid$(BFDecryptString, lngPos + 1, 8) = strBuff
                 lngPos = lngPos + 8
             Next
