@@ -957,7 +957,7 @@ DummyFun1:
         Private Function T_31(ByRef wordA As Long, ByRef wordB As Long) As Long
             Dim dblSum As Double
             dblSum = LongToDouble(wordA) + LongToDouble(wordB)
-            If dblSum > MODULUS Then
+            If dblSum >= MODULUS Then
                 dblSum = dblSum - MODULUS
             End If
             T_31 = DoubleToLong(dblSum)
