@@ -761,9 +761,9 @@ DummyFun1:
             Dim nKeyBytes As Long
 
             nKeyBytes = UBound(aBytes) - LBound(aBytes) + 1
-            If nKeyBytes < 0 Or nKeyBytes > MAXKEYBYTES Then
             'The key is cut to MAXKEYBYTES bytes
             If nKeyBytes > MAXKEYBYTES Then nKeyBytes = MAXKEYBYTES
+            If nKeyBytes < 0 Or nKeyBytes > MAXKEYBYTES Then
                 InitializeHashTable = x
                 Exit Function
             End If
