@@ -283,7 +283,7 @@ DummyFun1:
             If bRegistered = True Then
                 Dim arrWork(15) As Byte
                 Dim objRijndaelManaged As System.Security.Cryptography.RijndaelManaged
-                Dim arrKey(), arrWorkEncoded(), arrWorkClear() As Byte
+                Dim arrIV(), arrWorkEncoded(), arrWorkClear() As Byte
                 Dim lngLen As Integer
                 Dim objMemoryStream As System.IO.MemoryStream
                 Dim objCryptoStream As System.Security.Cryptography.CryptoStream
@@ -305,7 +305,7 @@ DummyFun1:
                 arrWork(14) = MyBit15
                 arrWork(15) = MyBit16
 
-                arrKey = arrWork
+                arrIV = arrWork
                 objMemoryStream = New IO.MemoryStream
                 strTextToBeEncrypted = CleanNull(strTextToBeEncrypted)
 
@@ -317,8 +317,8 @@ DummyFun1:
                     strEncryptionKey = Left(strEncryptionKey, 32)
                 Else
                     lngLen = Len(strEncryptionKey)
-                    Dim intLenKey As Integer = 32 - lngLen
-                    strEncryptionKey = strEncryptionKey & StrDup(intLenKey, "X")
+                    Dim intPadLength As Integer = 32 - lngLen
+                    strEncryptionKey = strEncryptionKey & StrDup(intPadLength, "X")
                 End If
                 arrWork = System.Text.Encoding.ASCII.GetBytes(strEncryptionKey.ToCharArray) 'CREATE A BYTEARRAY FROM 256 BIT KEY
 
@@ -326,7 +326,7 @@ DummyFun1:
 
                 Try
                     objCryptoStream = New CryptoStream(objMemoryStream, _
-                    objRijndaelManaged.CreateEncryptor(arrWork, arrKey), _
+                    objRijndaelManaged.CreateEncryptor(arrWork, arrIV), _
                     CryptoStreamMode.Write)
 
                     objCryptoStream.Write(arrWorkClear, 0, arrWorkClear.Length)
@@ -370,7 +370,7 @@ DummyFun1:
             If bRegistered = True Then
                 Dim arrWork(15) As Byte
                 Dim objRijndaelManaged As System.Security.Cryptography.RijndaelManaged
-                Dim arrKey, arrWorkEnc3 As Byte()
+                Dim arrIV, arrWorkEncoded As Byte()
                 Dim intLenKey As Integer
                 Dim objMemoryStream As System.IO.MemoryStream
                 Dim objCryptoStream As System.Security.Cryptography.CryptoStream
@@ -392,14 +392,14 @@ DummyFun1:
                 arrWork(14) = MyBit15
                 arrWork(15) = MyBit16
 
-                arrKey = arrWork
+                arrIV = arrWork
                 objRijndaelManaged = New RijndaelManaged
                 objMemoryStream = New System.IO.MemoryStream
                 Dim CleanString As String = String.Empty
 
                 'Since the encryption was encoded to base64 it must be
                 'decoded before decrypting the string
-                arrWorkEnc3 = System.Convert.FromBase64String(strTextToBeDecrypted)
+                arrWorkEncoded = System.Convert.FromBase64String(strTextToBeDecrypted)
                 intLenKey = Len(strEncryptionKey)
 
                 'The key is cut or padded with X to 32 characters
@@ -407,19 +407,19 @@ DummyFun1:
                     strEncryptionKey = Left(strEncryptionKey, 32)
                 Else
                     intLenKey = Len(strEncryptionKey)
-                    Dim intLenKey1 As Integer = 32 - intLenKey
-                    strEncryptionKey = strEncryptionKey & StrDup(intLenKey1, "X")
+                    Dim intPadLength As Integer = 32 - intLenKey
+                    strEncryptionKey = strEncryptionKey & StrDup(intPadLength, "X")
                 End If
                 arrWork = System.Text.Encoding.ASCII.GetBytes(strEncryptionKey.ToCharArray)
 
-                Dim arrWorkEnc2(arrWorkEnc3.Length) As Byte
+                Dim arrWorkClear(arrWorkEncoded.Length) As Byte
 
-                objMemoryStream = New IO.MemoryStream(arrWorkEnc3)
+                objMemoryStream = New IO.MemoryStream(arrWorkEncoded)
                 Try
                     objCryptoStream = New CryptoStream(objMemoryStream, _
-                    objRijndaelManaged.CreateDecryptor(arrWork, arrKey), _
+                    objRijndaelManaged.CreateDecryptor(arrWork, arrIV), _
                     CryptoStreamMode.Read)
-                    objCryptoStream.Read(arrWorkEnc2, 0, arrWorkEnc2.Length)
+                    objCryptoStream.Read(arrWorkClear, 0, arrWorkClear.Length)
                     If Not objCryptoStream.HasFlushedFinalBlock Then objCryptoStream.FlushFinalBlock()
                     objMemoryStream.Close()
                     objCryptoStream.Close()
@@ -428,7 +428,7 @@ DummyFun1:
 
                 'returns the value back to caller after converting it from encrypted 
                 'Byte to string format
-                Return (CleanNull(System.Text.Encoding.ASCII.GetString(arrWorkEnc2)))
+                Return (CleanNull(System.Text.Encoding.ASCII.GetString(arrWorkClear)))
             Else
                 Return "Trial version. Go to www.dorbebex.example to register"
             End If
