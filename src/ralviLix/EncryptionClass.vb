@@ -394,8 +394,6 @@ DummyFun1:
 
                 arrIV = arrWork
                 objRijndaelManaged = New RijndaelManaged
-                objMemoryStream = New System.IO.MemoryStream
-                Dim CleanString As String = String.Empty
 
                 'Since the encryption was encoded to base64 it must be
                 'decoded before decrypting the string
@@ -616,7 +614,7 @@ DummyFun1:
             If lngPaddingByte > 8 Then
                 lngPaddingByte = 0
             End If
-            BFDecryptString = Left$(BFDecryptString, CInt(lngLen - lngPaddingByte))
+            BFDecryptString = Left$(BFDecryptString, lngLen - lngPaddingByte)
         End Function
 
         Private Sub BFEncrypt(ByRef aBytes() As Byte)
@@ -757,14 +755,13 @@ DummyFun1:
         End Sub
         '
         Private Function InitializeHashTable(ByRef aBytes() As Byte) As Boolean
-            Dim x As Boolean
             Dim nKeyBytes As Long
 
             nKeyBytes = UBound(aBytes) - LBound(aBytes) + 1
             'The key is cut to MAXKEYBYTES bytes
             If nKeyBytes > MAXKEYBYTES Then nKeyBytes = MAXKEYBYTES
             If nKeyBytes < 0 Or nKeyBytes > MAXKEYBYTES Then
-                InitializeHashTable = x
+                InitializeHashTable = False
                 Exit Function
             End If
             Call Digest(aBytes, nKeyBytes)
