@@ -935,11 +935,9 @@ DummyFun1:
             Dim y As Long
 
             Call LongToWord4(x, a, b, C, d)
-            With Me
-                y = .T_31(.S_sbox(0, a), .S_sbox(1, b))
-                y = y Xor .S_sbox(2, C)
-                y = .T_31(y, .S_sbox(3, d))
-            End With
+            y = UnsignedAdd(S_sbox(0, a), S_sbox(1, b))
+            y = y Xor S_sbox(2, C)
+            y = UnsignedAdd(y, S_sbox(3, d))
             F = y
 
         End Function
@@ -951,13 +949,13 @@ DummyFun1:
             d = (w And &HFF) And &HFF
         End Sub
         '
-        Private Function T_31(ByRef wordA As Long, ByRef wordB As Long) As Long
+        Private Function UnsignedAdd(ByRef wordA As Long, ByRef wordB As Long) As Long
             Dim dblSum As Double
             dblSum = LongToDouble(wordA) + LongToDouble(wordB)
             If dblSum >= MODULUS Then
                 dblSum = dblSum - MODULUS
             End If
-            T_31 = DoubleToLong(dblSum)
+            UnsignedAdd = DoubleToLong(dblSum)
         End Function
         '
         Private Function LongToDouble(ByRef value As Long) As Double
