@@ -760,7 +760,7 @@ DummyFun1:
             nKeyBytes = UBound(aBytes) - LBound(aBytes) + 1
             'The key is cut to MAXKEYBYTES bytes
             If nKeyBytes > MAXKEYBYTES Then nKeyBytes = MAXKEYBYTES
-            If nKeyBytes < 0 Or nKeyBytes > MAXKEYBYTES Then
+            If nKeyBytes < 0 Then
                 InitializeHashTable = False
                 Exit Function
             End If
